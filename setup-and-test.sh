@@ -1,0 +1,17 @@
+#!/usr/bin/env bash
+# Installs what a new Debian machine lacks, builds the solution and runs the tests.
+# Safe to run again: it installs only what is missing.
+set -euo pipefail
+cd "$(dirname "$0")"
+
+missing=""
+for package in mono-complete xvfb xauth; do
+  dpkg -s "$package" >/dev/null 2>&1 || missing="$missing $package"
+done
+if [ -n "$missing" ]; then
+  apt-get update
+  DEBIAN_FRONTEND=noninteractive apt-get install -y $missing
+fi
+
+dotnet build PridaVia.slnx
+xvfb-run -a dotnet test PridaVia.slnx --no-build
