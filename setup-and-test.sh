@@ -5,7 +5,7 @@ set -euo pipefail
 cd "$(dirname "$0")"
 
 missing=""
-for package in mono-complete xvfb xauth; do
+for package in mono-complete xvfb xauth sqlite3; do
   dpkg -s "$package" >/dev/null 2>&1 || missing="$missing $package"
 done
 if [ -n "$missing" ]; then
@@ -14,4 +14,4 @@ if [ -n "$missing" ]; then
 fi
 
 dotnet build PridaVia.slnx
-xvfb-run -a dotnet test PridaVia.slnx --no-build
+MONO_IOMAP=all xvfb-run -a dotnet test PridaVia.slnx --no-build

@@ -647,9 +647,10 @@ Public Class Dac
             Dim connection As DbConnection = factory.CreateConnection()
 
             ' SqlClient connects to the local SQLEXPRESS instance with Windows authentication;
-            ' OleDb opens the Jet file at DataPath.
+            ' SQLite and OleDb open the file at DataPath.
             Select Case _providerName
                 Case "System.Data.SQLite"
+                    connectionstring = String.Format("Data Source={0}", myDataPath)
                 Case "System.Data.SqlClient"
                     connectionstring = "Data Source=.\sqlexpress;Initial Catalog=ClientDB09ASQL;Integrated Security=True"
                 Case "Pervasive.Data.SqlClient"

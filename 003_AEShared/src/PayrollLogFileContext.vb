@@ -124,7 +124,7 @@ Public Class PayrollLogFileContext
 
 
     strSQL.Append("[StageText], ")
-    paramlist(6) = Parameter("@StageText", pLogfileEntry.StageNumber)
+    paramlist(6) = Parameter("@StageText", pLogfileEntry.StageText)
     strParams.Append("@StageText, ")
 
     ' The last column closes the list, so it takes no trailing comma.

@@ -182,6 +182,7 @@ Namespace Janus.Windows.GridEX
             Controls.Add(m_View)
             AddHandler m_View.CurrentCellDirtyStateChanged, Sub() m_View.CommitEdit(DataGridViewDataErrorContexts.Commit)
             AddHandler m_View.CellValueChanged, AddressOf OnCellValueChanged
+            AddHandler m_View.CellFormatting, AddressOf OnCellFormatting
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
@@ -301,7 +302,18 @@ Namespace Janus.Windows.GridEX
                 Exit Sub
             End If
             Dim Value As Object = If(Column.IsCheckBox OrElse row.DataRow.Table.Columns.Contains(key), row.Cells(key).Value, Nothing)
-            m_View.Rows(Index).Cells(Column.Key).Value = If(Column.HasValueList, Column.ValueList.TextFor(Value), Value)
+            m_View.Rows(Index).Cells(Column.Key).Value = Value
+        End Sub
+
+        ''' <summary>
+        ''' A column with a value list shows the list's text for the code the cell holds.
+        ''' </summary>
+        Private Sub OnCellFormatting(ByVal sender As Object, ByVal e As DataGridViewCellFormattingEventArgs)
+            Dim Column As GridEXColumn = RootTable.Columns(m_View.Columns(e.ColumnIndex).Name)
+            If Column IsNot Nothing AndAlso Column.HasValueList Then
+                e.Value = Column.ValueList.TextFor(e.Value)
+                e.FormattingApplied = True
+            End If
         End Sub
 
         Private Sub OnCellValueChanged(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)

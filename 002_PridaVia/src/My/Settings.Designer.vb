@@ -43,6 +43,15 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("System.Data.OleDb")>  _
+        Public ReadOnly Property ProviderName() As String
+            Get
+                Return CType(Me("ProviderName"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
