@@ -50,7 +50,7 @@ Public Class CompanyDataTests
         Dim Templates As New PayrollTemplatesContext(Links, New PayrollCompany(m_DataPath))
         Dim CompanyFolder As String = m_DataPath.Substring(0, m_DataPath.LastIndexOf("\") + 1)
 
-        Assert.AreEqual(TestCompany.Folder & "/Data\Templates\", Templates.MasterPath)
+        Assert.AreEqual(TestCompany.Folder.Replace("/", "\") & "\Data\Templates\", Templates.MasterPath)
         Assert.AreEqual(CompanyFolder & "Templates\", Templates.SpecificPath)
         Assert.AreEqual(CompanyFolder & "DOCUMENTS\", Templates.OutputPath)
         Assert.IsTrue(IO.Directory.Exists(Templates.MasterPath) AndAlso IO.Directory.Exists(Templates.OutputPath))
