@@ -68,7 +68,7 @@ Namespace Janus.Windows.ButtonBar
     Public Class ButtonBarItem
         Implements IKeyed
 
-        Friend ReadOnly Button As New Button With {.Size = New Size(90, 80), .TextImageRelation = TextImageRelation.ImageAboveText, .FlatStyle = FlatStyle.Flat}
+        Friend ReadOnly Button As New Button With {.Size = New Size(66, 80), .Margin = New Padding(2), .TextImageRelation = TextImageRelation.ImageAboveText, .FlatStyle = FlatStyle.Flat}
         Private m_Key As String = String.Empty
         Private m_Visible As Boolean = True
 
