@@ -1,0 +1,82 @@
+Imports System.Threading
+
+''' <summary>
+''' Runs WebClientProgress from its start against the update server's stand-in on this machine.
+''' </summary>
+Public Class UpdateDownloadTests
+
+    Private m_Folder As String
+    Private m_Server As Process
+
+    Private Function RepositoryFile(ByVal pPath As String) As String
+        Dim Root As String = IO.Path.GetDirectoryName(GetType(UpdateDownloadTests).Assembly.Location)
+        Do Until IO.File.Exists(IO.Path.Combine(Root, pPath))
+            Root = IO.Path.GetDirectoryName(Root)
+        Loop
+        Return IO.Path.Combine(Root, pPath)
+    End Function
+
+    <SetUp>
+    Public Sub StartServer()
+        m_Folder = IO.Path.Combine(IO.Path.GetTempPath, "pridavia-tests", Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(m_Folder & "/temp")
+        SaveSetting("CM+", "controls", "Datapath", m_Folder & "/data")
+        m_Server = Process.Start(New ProcessStartInfo("bash", RepositoryFile("stubs/UpdateServer/serve.sh") & " " & m_Folder & "/www") With {.UseShellExecute = False})
+        For Wait As Integer = 1 To 100
+            Try
+                Using Client As New Net.WebClient
+                    Client.DownloadData("http://updates.example/registrations/Docs/PayrollUpdate.exe")
+                End Using
+                Exit For
+            Catch ex As Net.WebException
+                Thread.Sleep(100)
+            End Try
+        Next
+    End Sub
+
+    <TearDown>
+    Public Sub StopServer()
+        m_Server.Kill()
+        DeleteSetting("CM+", "controls", "Datapath")
+    End Sub
+
+    ''' <summary>
+    ''' Starts the downloader as the payroll program does, with TEMP set, and waits until the
+    ''' download has ended in the temporary folder; then presses Return on the box it shows.
+    ''' </summary>
+    Private Function Download(ByVal pName As String, ByVal pSize As Long) As Process
+        Dim Info As New ProcessStartInfo("mono", """" & RepositoryFile("004_WebClientProgress/src/bin/Debug/net48/WebClientProgress.exe") & """ ""5|" & pName & "|0""")
+        Info.UseShellExecute = False
+        Info.EnvironmentVariables("TEMP") = m_Folder & "/temp"
+        Dim Downloader As Process = Process.Start(Info)
+        Dim Temporary As New IO.FileInfo(m_Folder & "/temp/" & pName & "5.exe")
+        For Wait As Integer = 1 To 200
+            Temporary.Refresh()
+            If Temporary.Exists AndAlso Temporary.Length = pSize Then Exit For
+            Thread.Sleep(100)
+        Next
+        Thread.Sleep(2000)
+        Process.Start("xdotool", "key Return").WaitForExit()
+        Thread.Sleep(2000)
+        Return Downloader
+    End Function
+
+    <Test>
+    Public Sub FinishedDownloadIsCopiedIntoTheUpdateFolder()
+        Dim Served As Byte() = IO.File.ReadAllBytes(m_Folder & "/www/registrations/Docs/PayrollUpdate.exe")
+        Using Downloader As Process = Download("PayrollUpdate", Served.Length)
+            Assert.AreEqual(Served, IO.File.ReadAllBytes(m_Folder & "/data/Update/PayrollUpdate5.exe"))
+            Downloader.Kill()
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub UpdateMissingOnTheServerIsNotCopied()
+        Using Downloader As Process = Download("NoSuchUpdate", 0)
+            Assert.IsFalse(Downloader.HasExited)
+            Assert.IsFalse(IO.File.Exists(m_Folder & "/data/Update/NoSuchUpdate5.exe"))
+            Downloader.Kill()
+        End Using
+    End Sub
+
+End Class
