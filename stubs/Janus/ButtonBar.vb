@@ -1,5 +1,6 @@
 ' Stand-in for the Janus ButtonBar (see Common.vb): each group's items are shown as buttons in a row.
 Imports System.ComponentModel
+Imports Janus.Windows.Common
 
 Namespace Janus.Windows.ButtonBar
 
@@ -47,23 +48,6 @@ Namespace Janus.Windows.ButtonBar
         Public Property GroupsStyle As VisualStyle
         Public Property ItemsStyle As VisualStyle
     End Class
-
-    ''' <summary>
-    ''' A list of keyed entries found by key without regard to case, or by position.
-    ''' </summary>
-    Public Class KeyedList(Of T As {Class, IKeyed})
-        Inherits List(Of T)
-
-        Default Public Overloads ReadOnly Property Item(ByVal key As String) As T
-            Get
-                Return Me.Find(Function(entry) String.Equals(entry.Key, key, StringComparison.OrdinalIgnoreCase))
-            End Get
-        End Property
-    End Class
-
-    Public Interface IKeyed
-        ReadOnly Property Key As String
-    End Interface
 
     Public Class ButtonBarItem
         Implements IKeyed

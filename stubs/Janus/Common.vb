@@ -9,6 +9,23 @@ Namespace Janus.Windows.Common
         Office2010
     End Enum
 
+    ''' <summary>
+    ''' A list of keyed entries found by key without regard to case, or by position.
+    ''' </summary>
+    Public Class KeyedList(Of T As {Class, IKeyed})
+        Inherits List(Of T)
+
+        Default Public Overloads ReadOnly Property Item(ByVal key As String) As T
+            Get
+                Return Me.Find(Function(entry) String.Equals(entry.Key, key, StringComparison.OrdinalIgnoreCase))
+            End Get
+        End Property
+    End Class
+
+    Public Interface IKeyed
+        ReadOnly Property Key As String
+    End Interface
+
     Public Class JanusColorScheme
         Public Property Name As String
         Public Property ActiveCaptionColor As Color

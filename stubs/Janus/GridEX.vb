@@ -1,6 +1,7 @@
 ' Stand-in for the Janus GridEX (see Common.vb): a DataGridView that shows the rows of its DataSource
 ' in the columns its layout lists, with unbound check box columns, value lists and one filter.
 Imports System.ComponentModel
+Imports Janus.Windows.Common
 
 Namespace Janus.Windows.GridEX
 
@@ -53,7 +54,9 @@ Namespace Janus.Windows.GridEX
     End Class
 
     Public Class GridEXColumn
-        Public Property Key As String
+        Implements IKeyed
+
+        Public Property Key As String Implements IKeyed.Key
         Public Property Caption As String
         Public Property HasValueList As Boolean
         Public ReadOnly Property ValueList As New GridEXValueListItemCollection
@@ -77,7 +80,7 @@ Namespace Janus.Windows.GridEX
     Public Class GridEXTable
         Private ReadOnly m_Grid As GridEX
 
-        Public ReadOnly Property Columns As New GridEXColumnCollection
+        Public ReadOnly Property Columns As New KeyedList(Of GridEXColumn)
         Public ReadOnly Property Groups As New List(Of Object)
 
         Friend Sub New(ByVal grid As GridEX)
@@ -90,16 +93,6 @@ Namespace Janus.Windows.GridEX
         Public Sub ApplyFilter(ByVal condition As GridEXFilterCondition)
             m_Grid.SetFilter(condition)
         End Sub
-    End Class
-
-    Public Class GridEXColumnCollection
-        Inherits List(Of GridEXColumn)
-
-        Default Public Overloads ReadOnly Property Item(ByVal key As String) As GridEXColumn
-            Get
-                Return Me.Find(Function(column) String.Equals(column.Key, key, StringComparison.OrdinalIgnoreCase))
-            End Get
-        End Property
     End Class
 
     Public Class GridEXCell
