@@ -163,7 +163,6 @@ Namespace Janus.Windows.GridEX
         Private ReadOnly m_Listed As New List(Of GridEXRow)
         Private m_Filter As GridEXFilterCondition
         Private m_Layout As GridEXLayout
-        Private m_Row As Integer
 
         Public ReadOnly Property RootTable As GridEXTable
         Public Property DataSource As Object
@@ -238,19 +237,15 @@ Namespace Janus.Windows.GridEX
             End Get
         End Property
 
+        ''' <summary>
+        ''' The position of CurrentRow among the listed rows.
+        ''' </summary>
         Public Property Row As Integer
-            Get
-                Return m_Row
-            End Get
-            Set(ByVal value As Integer)
-                m_Row = value
-            End Set
-        End Property
 
         Public ReadOnly Property CurrentRow As GridEXRow
             Get
-                If m_Row >= 0 AndAlso m_Row < m_Listed.Count Then
-                    Return m_Listed(m_Row)
+                If Row >= 0 AndAlso Row < m_Listed.Count Then
+                    Return m_Listed(Row)
                 End If
                 Return Nothing
             End Get
@@ -283,8 +278,8 @@ Namespace Janus.Windows.GridEX
                     ShowCell(Shown, Column.Key)
                 Next
             Next
-            If m_Row >= m_Listed.Count Then
-                m_Row = 0
+            If Row >= m_Listed.Count Then
+                Row = 0
             End If
         End Sub
 
