@@ -15,11 +15,7 @@ Module TestCompany
     ''' </summary>
     Public Function Make() As String
         Folder = IO.Path.Combine(IO.Path.GetTempPath, "pridavia-tests", Guid.NewGuid.ToString("N"))
-        Dim Root As String = IO.Path.GetDirectoryName(GetType(TestCompany).Assembly.Location)
-        Do Until IO.File.Exists(IO.Path.Combine(Root, "stubs/company/make-company.sh"))
-            Root = IO.Path.GetDirectoryName(Root)
-        Loop
-        Dim Info As New ProcessStartInfo("bash", IO.Path.Combine(Root, "stubs/company/make-company.sh") & " " & Folder & "/co1/company.mdb " & Folder & "/Data")
+        Dim Info As New ProcessStartInfo("bash", RepositoryFile("stubs/company/make-company.sh") & " " & Folder & "/co1/company.mdb " & Folder & "/Data")
         Info.UseShellExecute = False
         Info.RedirectStandardOutput = True
         Using Script As Process = Process.Start(Info)
@@ -30,6 +26,17 @@ Module TestCompany
         Dac.ProviderName = "System.Data.SQLite"
         Dac.DataPath = (Folder & "/co1/company.mdb").Replace("/", "\")
         Return Dac.DataPath
+    End Function
+
+    ''' <summary>
+    ''' The full path of a file of this repository, found from the tests' build folder upwards.
+    ''' </summary>
+    Public Function RepositoryFile(ByVal pPath As String) As String
+        Dim Root As String = IO.Path.GetDirectoryName(GetType(TestCompany).Assembly.Location)
+        Do Until IO.File.Exists(IO.Path.Combine(Root, pPath))
+            Root = IO.Path.GetDirectoryName(Root)
+        Loop
+        Return IO.Path.Combine(Root, pPath)
     End Function
 
     ''' <summary>

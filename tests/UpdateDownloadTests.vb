@@ -8,20 +8,12 @@ Public Class UpdateDownloadTests
     Private m_Folder As String
     Private m_Server As Process
 
-    Private Function RepositoryFile(ByVal pPath As String) As String
-        Dim Root As String = IO.Path.GetDirectoryName(GetType(UpdateDownloadTests).Assembly.Location)
-        Do Until IO.File.Exists(IO.Path.Combine(Root, pPath))
-            Root = IO.Path.GetDirectoryName(Root)
-        Loop
-        Return IO.Path.Combine(Root, pPath)
-    End Function
-
     <SetUp>
     Public Sub StartServer()
         m_Folder = IO.Path.Combine(IO.Path.GetTempPath, "pridavia-tests", Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(m_Folder & "/temp")
         SaveSetting("CM+", "controls", "Datapath", m_Folder & "/data")
-        m_Server = Process.Start(New ProcessStartInfo("bash", RepositoryFile("stubs/UpdateServer/serve.sh") & " " & m_Folder & "/www") With {.UseShellExecute = False})
+        m_Server = Process.Start(New ProcessStartInfo("bash", TestCompany.RepositoryFile("stubs/UpdateServer/serve.sh") & " " & m_Folder & "/www") With {.UseShellExecute = False})
         For Wait As Integer = 1 To 100
             Try
                 Using Client As New Net.WebClient
@@ -45,7 +37,7 @@ Public Class UpdateDownloadTests
     ''' download has ended in the temporary folder; then presses Return on the box it shows.
     ''' </summary>
     Private Function Download(ByVal pName As String, ByVal pSize As Long) As Process
-        Dim Info As New ProcessStartInfo("mono", """" & RepositoryFile("004_WebClientProgress/src/bin/Debug/net48/WebClientProgress.exe") & """ ""5|" & pName & "|0""")
+        Dim Info As New ProcessStartInfo("mono", """" & TestCompany.RepositoryFile("004_WebClientProgress/src/bin/Debug/net48/WebClientProgress.exe") & """ ""5|" & pName & "|0""")
         Info.UseShellExecute = False
         Info.EnvironmentVariables("TEMP") = m_Folder & "/temp"
         Dim Downloader As Process = Process.Start(Info)
