@@ -89,6 +89,7 @@ Public Class WebClientProgressForm
             BtnDetails.Visible = True
         Else
             BtnDetails.Visible = False
+            isBusy = IStatus.isNothing
             MessageBox.Show("Download Not Complete: " & e.Error.Message)
         End If
     End Sub
