@@ -7,13 +7,20 @@ Public Class UpdateDownloadTests
 
     Private m_Folder As String
     Private m_Server As Process
+    Private ReadOnly m_Requests As New List(Of String)
 
     <SetUp>
     Public Sub StartServer()
         m_Folder = IO.Path.Combine(IO.Path.GetTempPath, "pridavia-tests", Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(m_Folder & "/temp")
         SaveSetting("CM+", "controls", "Datapath", m_Folder & "/data")
-        m_Server = Process.Start(New ProcessStartInfo("bash", TestCompany.RepositoryFile("stubs/UpdateServer/serve.sh") & " " & m_Folder & "/www") With {.UseShellExecute = False})
+        m_Server = Process.Start(New ProcessStartInfo("bash", TestCompany.RepositoryFile("stubs/UpdateServer/serve.sh") & " " & m_Folder & "/www") With {.UseShellExecute = False, .RedirectStandardError = True})
+        AddHandler m_Server.ErrorDataReceived, Sub(sender, e)
+                                                   SyncLock m_Requests
+                                                       m_Requests.Add(e.Data)
+                                                   End SyncLock
+                                               End Sub
+        m_Server.BeginErrorReadLine()
         For Wait As Integer = 1 To 100
             Try
                 Using Client As New Net.WebClient
@@ -62,11 +69,19 @@ Public Class UpdateDownloadTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' After the box that says the download is not complete, a click on Download asks the server again.
+    ''' </summary>
     <Test>
     Public Sub UpdateMissingOnTheServerIsNotCopied()
         Using Downloader As Process = Download("NoSuchUpdate", 0)
             Assert.IsFalse(Downloader.HasExited)
             Assert.IsFalse(IO.File.Exists(m_Folder & "/data/Update/NoSuchUpdate5.exe"))
+            Process.Start("xdotool", "search --name ""^Lanviria Update Downloader$"" mousemove --window %1 350 25 click 1").WaitForExit()
+            Thread.Sleep(2000)
+            SyncLock m_Requests
+                Assert.AreEqual(2, m_Requests.FindAll(Function(Request) Request IsNot Nothing AndAlso Request.Contains("GET /registrations/Docs/NoSuchUpdate.exe")).Count)
+            End SyncLock
             Downloader.Kill()
         End Using
     End Sub
