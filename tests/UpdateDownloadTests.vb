@@ -14,6 +14,7 @@ Public Class UpdateDownloadTests
         m_Folder = IO.Path.Combine(IO.Path.GetTempPath, "pridavia-tests", Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(m_Folder & "/temp")
         SaveSetting("CM+", "controls", "Datapath", m_Folder & "/data")
+        m_Requests.Clear()
         m_Server = Process.Start(New ProcessStartInfo("bash", TestCompany.RepositoryFile("stubs/UpdateServer/serve.sh") & " " & m_Folder & "/www") With {.UseShellExecute = False, .RedirectStandardError = True})
         AddHandler m_Server.ErrorDataReceived, Sub(sender, e)
                                                    SyncLock m_Requests
