@@ -48,7 +48,7 @@ Public Class WebClientProgressForm
 
     Private Sub webClient_DownloadFileCompleted(ByVal sender As Object, ByVal e As AsyncCompletedEventArgs) Handles webClient.DownloadFileCompleted
         downloadButton.Text = "Download"
-        If e.Error Is Nothing Then
+        If e.Error Is Nothing AndAlso Not e.Cancelled Then
             MessageBox.Show("Download Complete")
             lblDownload.Text = "File Downloaded :" & sfilename & " Version " & dVersion
             downloadButton.Text = "Run Update"
@@ -90,7 +90,7 @@ Public Class WebClientProgressForm
         Else
             BtnDetails.Visible = False
             isBusy = IStatus.isNothing
-            MessageBox.Show("Download Not Complete: " & e.Error.Message)
+            MessageBox.Show("Download Not Complete: " & If(e.Error Is Nothing, "Cancelled", e.Error.Message))
         End If
     End Sub
 
