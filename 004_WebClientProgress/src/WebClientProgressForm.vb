@@ -162,7 +162,7 @@ Public Class WebClientProgressForm
 
         Catch e As Exception
 
-            Console.WriteLine("Could not start process " & ProcessPath & "  " & e.Message.ToString)
+            MsgBox("Could not start process " & ProcessPath & "  " & e.Message.ToString)
         End Try
     End Sub
 
@@ -209,7 +209,7 @@ Public Class WebClientProgressForm
             System.IO.File.Copy(sOrgFile, sNewFile)
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
     End Sub
 
