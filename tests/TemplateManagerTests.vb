@@ -53,9 +53,12 @@ Public Class TemplateManagerTests
     <Test>
     Public Sub TreeHoldsMasterAndCompanyTemplatesUnderOneRoot()
         IO.File.Copy(m_Templates.MasterPath & "Enrolment Letter.docx", m_Templates.SpecificPath & "Company Letter.docx")
+        IO.Directory.CreateDirectory(m_Templates.MasterPath & "Master Category")
+        IO.File.Copy(m_Templates.MasterPath & "Enrolment Letter.docx", m_Templates.MasterPath & "Master Category\Category Letter.docx")
         Open(True)
         Assert.AreEqual(1, m_Manager.TreeView1.Nodes.Count)
-        Assert.AreEqual({"Enrolment Letter.docx", "Company Letter.docx"}, m_Manager.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(Node) Node.Text))
+        Assert.AreEqual({"Enrolment Letter.docx", "Master Category", "Company Letter.docx"}, m_Manager.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(Node) Node.Text))
+        Assert.AreEqual("Master Category", NodeOf(m_Templates.MasterPath & "Master Category\Category Letter.docx").Parent.Text)
     End Sub
 
     <Test>
@@ -85,6 +88,28 @@ Public Class TemplateManagerTests
         Dim Asked As List(Of String) = TestScreen.Answering(DialogResult.Yes, Sub() Click(m_Templates.SpecificPath & "New Category1", "btnCategoriesDelete"))
         Assert.AreEqual({"Delete Category: Delete Category New Category1."}, Asked)
         Assert.IsFalse(IO.Directory.Exists(m_Templates.SpecificPath & "New Category1"))
+    End Sub
+
+    ''' <summary>
+    ''' A nested entry is renamed and deleted in its own folder, not in a top-level one of the same name.
+    ''' </summary>
+    <Test>
+    Public Sub NestedEntriesAreRenamedAndDeletedWhereTheyAre()
+        Dim Nested As String = m_Templates.SpecificPath & "Letters\Old"
+        IO.Directory.CreateDirectory(Nested)
+        IO.Directory.CreateDirectory(m_Templates.SpecificPath & "Old")
+        IO.File.Copy(m_Templates.MasterPath & "Enrolment Letter.docx", Nested & "\Nested.docx")
+        Open(True)
+        Dim Node As TreeNode = NodeOf(Nested & "\Nested.docx")
+        TestScreen.PressOn(m_Manager.TreeView1, Node)
+        Node.BeginEdit()
+        m_Manager.TreeView1.Controls.OfType(Of TextBox).Single.Text = "Renamed.docx"
+        Assert.IsEmpty(TestScreen.Answering(DialogResult.OK, Sub() Node.EndEdit(False)))
+        Assert.IsTrue(IO.File.Exists(Nested & "\Renamed.docx"))
+
+        TestScreen.Answering(DialogResult.Yes, Sub() Click(Nested, "btnCategoriesDelete"))
+        Assert.IsFalse(IO.Directory.Exists(Nested))
+        Assert.IsTrue(IO.Directory.Exists(m_Templates.SpecificPath & "Old"))
     End Sub
 
     <Test>

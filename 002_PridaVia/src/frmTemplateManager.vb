@@ -6,7 +6,7 @@ Public Class frmTemplateManager
 
     ''' <summary>
     ''' rootDir is reassigned by SetRoot. After Load it holds the company path, or "" when that
-    ''' folder is missing, so renames, new categories and category deletes resolve against it.
+    ''' folder is missing, so new categories are made in it.
     ''' </summary>
     Dim rootDir As String = MDIComms.Context.TemplateHandler.MasterPath
     Dim rootSDir As String = MDIComms.Context.TemplateHandler.SpecificPath
@@ -225,11 +225,10 @@ Public Class frmTemplateManager
                 For Each folder In subDirectoryEntries
 
                     fn = System.IO.Path.GetFileName(folder)
-                    ' Only the company pass (Iter True) creates folder nodes. The master pass
-                    ' follows a subfolder only when a node with that name already exists under the
-                    ' parent.
+                    ' The master pass (Iter False) reuses a node with that name under the parent,
+                    ' else adds one. The company pass always adds its folder nodes.
                     If Not Iter Then
-                        tr = parentNode.Nodes(fn)
+                        tr = If(parentNode.Nodes(fn), parentNode.Nodes.Add(fn, fn))
                     Else
                         tr = parentNode.Nodes.Add(fn, fn)
                     End If
@@ -289,18 +288,17 @@ Public Class frmTemplateManager
                     m_SelectedNode = Nothing
                 Else
                     If Not m_SelectedNode Is Nothing Then
-                        ' Paths are built by appending the label to rootDir, so rootDir must end
-                        ' in a separator. Renames only resolve for entries directly under it.
-                        If System.IO.Directory.Exists(rootDir & e.Label) Then   'if directory. can be different from current
+                        ' The node's Tag is its full path and ends in the text the node had before
+                        ' the edit (LabelEdit, captured in MouseDown or CreateNewCategory), so the
+                        ' new path swaps that text for the label, in the entry's own folder.
+                        Dim sName As String = CStr(m_SelectedNode.Tag) 'directory or file
+                        Dim dName As String = Strings.Left(sName, Len(sName) - Len(LabelEdit)) & e.Label
+                        If System.IO.Directory.Exists(dName) Then   'if directory. can be different from current
                             e.CancelEdit = True
                             m_SelectedNode.EndEdit(True)
                         Else
-                            ' LabelEdit holds the text the node had before the edit, captured in
-                            ' MouseDown or CreateNewCategory.
-                            Dim sName As String = rootDir & LabelEdit 'directory or file
-                            Dim dName As String = rootDir & e.Label
-                            Dim fp As New System.Security.Permissions.FileIOPermission(Security.Permissions.FileIOPermissionAccess.Write, rootDir & LabelEdit)
-                            fp.AddPathList(Security.Permissions.FileIOPermissionAccess.Write Or Security.Permissions.FileIOPermissionAccess.Read, rootDir & LabelEdit)
+                            Dim fp As New System.Security.Permissions.FileIOPermission(Security.Permissions.FileIOPermissionAccess.Write, sName)
+                            fp.AddPathList(Security.Permissions.FileIOPermissionAccess.Write Or Security.Permissions.FileIOPermissionAccess.Read, sName)
                             Try
                                 fp.Demand()
                                 FileSystem.Rename(sName, dName)
@@ -309,8 +307,10 @@ Public Class frmTemplateManager
                                 m_SelectedNode.EndEdit(False)
                             Catch ex As Security.SecurityException
                                 MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Security exception")
+                                e.CancelEdit = True
                             Catch ex As Exception
                                 MsgBox(ex.Message, MsgBoxStyle.OkOnly, "General Exception")
+                                e.CancelEdit = True
                             End Try
                         End If
                     End If
@@ -399,8 +399,8 @@ Public Class frmTemplateManager
             If Not m_SelectedNode.Parent Is Nothing Then
                 If Not m_SelectedNode.Tag.ToString.Contains(".") Then
                     ' Only files directly in the folder count toward the warning; subfolders do
-                    ' not.
-                    dir = Directory.GetFiles(rootDir & m_SelectedNode.Text)
+                    ' not. The node's Tag is the folder's full path.
+                    dir = Directory.GetFiles(CStr(m_SelectedNode.Tag))
                     If dir.Length > 0 Then
                         msg = "There are templates in the selected category " & m_SelectedNode.Text & "." & vbCrLf & "Are you sure you want to delete this category?"
                     Else
@@ -408,8 +408,8 @@ Public Class frmTemplateManager
                     End If
                     ' Any answer other than No deletes the folder and everything under it.
                     If MsgBox(msg, MsgBoxStyle.Information Or MsgBoxStyle.YesNo, "Delete Category") <> MsgBoxResult.No Then
-                        If Directory.Exists(rootDir & m_SelectedNode.Text) Then
-                            Directory.Delete(rootDir & m_SelectedNode.Text, True)
+                        If Directory.Exists(CStr(m_SelectedNode.Tag)) Then
+                            Directory.Delete(CStr(m_SelectedNode.Tag), True)
                         End If
                         TreeView1.Nodes.Clear()
                         SetRoot(False)
@@ -573,7 +573,7 @@ Public Class frmTemplateManager
             'Cant drag if not file
             If draggedNode Is Nothing OrElse Not draggedNode.Tag.ToString.Contains(".") Then Exit Sub
             'cant drag onto itself
-            If draggedNode.Tag.ToString.Contains(CStr(targetNode.Tag)) Then Exit Sub
+            If draggedNode.Parent Is targetNode Then Exit Sub
             ' Must be directory and not file and not current file
             If Not draggedNode.Equals(targetNode) AndAlso Not ContainsNode(draggedNode, targetNode) AndAlso
                Not targetNode.Parent Is Nothing AndAlso
@@ -657,8 +657,9 @@ Public Class frmTemplateManager
         If Master Then
             'copy to master
             SrcStr = m_SelectedNode.Tag.ToString.Replace(my_TemplateHandler.SpecificPath, my_TemplateHandler.MasterPath)
-            ' Collapses doubled separators left when the two roots end differently.
-            SrcStr = SrcStr.Replace("\\", "\")
+            ' Collapses doubled separators left when the two roots end differently, after the
+            ' first character so that a network path keeps its leading "\\".
+            SrcStr = Strings.Left(SrcStr, 1) & Mid(SrcStr, 2).Replace("\\", "\")
         Else
             'copy to company
             SrcStr = m_SelectedNode.Tag.ToString.Replace(my_TemplateHandler.MasterPath, my_TemplateHandler.SpecificPath)
