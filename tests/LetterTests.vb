@@ -39,11 +39,11 @@ Public Class LetterTests
     ''' <summary>
     ''' Fills the template for one employee as PrintOut does.
     ''' </summary>
-    Private Function Letter(ByVal pRefNo As Integer) As String
+    Private Function Letter(ByVal pRefNo As Integer, Optional ByVal pTemplate As String = Nothing) As String
         Dac.DataPath = m_DataPath
         Dim Employee As DataTable = Dac.ExecDataTable("SELECT PE.TITLE, PE.FORENAME, PE.SURNAME, PE.ADDRESS1, PE.ADDRESS2, PE.ADDRESS3, PE.ADDRESS4, PE.POSTCODE, PE.AEASSESMENTDATE, PE.DeferDate, PP.NAME AS PensionProviderName " &
                                                       "FROM PAY_EMPLOYEE AS PE LEFT JOIN PAY_PENSIONS AS PP ON PE.PENSIONLINK = PP.REFNO WHERE PE.RefNo = " & pRefNo)
-        Dim Parser As New KCommsTemplateParser(Template, m_Output, Employee, New PayrollCompany(m_DataPath))
+        Dim Parser As New KCommsTemplateParser(If(pTemplate, Template), m_Output, Employee, New PayrollCompany(m_DataPath))
         Parser.setBookmarks()
         Return Parser.ProcessBookmarks()
     End Function
@@ -88,6 +88,33 @@ Public Class LetterTests
         StringAssert.Contains("you are enrolled with Northern Pension Trust.", Text(11))
         StringAssert.Contains("Deferred to: " & New PayrollCompany(m_DataPath).DeferDate & ". Payroll number: .", Text(11))
         Assert.AreEqual("Yours sincerely, Joan Baker", Text(12))
+    End Sub
+
+    <Test>
+    Public Sub ANullAddressLineIsLeftOut()
+        Dac.ExecNonQuery("UPDATE PAY_EMPLOYEE SET ADDRESS2 = NULL WHERE RefNo = 1")
+        Assert.AreEqual({"12 Mill Lane", "Porthaven", "PH2 3CD", "", ""}, Paragraphs(Letter(1)).Skip(5).Take(5))
+    End Sub
+
+    ''' <summary>
+    ''' Simple fields after a filled one: one whose run has no properties, one with no run and an
+    ''' unknown one with no run. Each is left as it is.
+    ''' </summary>
+    <Test>
+    Public Sub SimpleFieldsWithoutARunOrItsPropertiesAreLeftAsTheyAre()
+        Using Document As WordprocessingDocument = WordprocessingDocument.Create(TestCompany.Folder & "/Fields.docx", DocumentFormat.OpenXml.WordprocessingDocumentType.Document)
+            Document.AddMainDocumentPart().Document = New Document(New Body(New Paragraph(
+                New SimpleField(New Run(New RunProperties(New Bold), New Text("«EmployeeSurname»"))) With {.Instruction = " MERGEFIELD EmployeeSurname "},
+                New SimpleField(New Run(New Text("«EmployeeForename»"))) With {.Instruction = " MERGEFIELD EmployeeForename "},
+                New SimpleField() With {.Instruction = " MERGEFIELD EmployeeTitle "},
+                New SimpleField() With {.Instruction = " MERGEFIELD Unknown "})))
+        End Using
+        Using Filled As WordprocessingDocument = WordprocessingDocument.Open(Letter(1, TestCompany.Folder.Replace("/", "\") & "\Fields.docx"), False)
+            Dim Runs As List(Of Run) = Filled.MainDocumentPart.Document.Body.Descendants(Of Run).ToList
+            Assert.AreEqual({"Adams", "«EmployeeForename»"}, Runs.Select(Function(Part) Part.InnerText))
+            Assert.IsNotNull(Runs(0).RunProperties.Bold)
+            Assert.IsNull(Runs(1).RunProperties)
+        End Using
     End Sub
 
     <Test>

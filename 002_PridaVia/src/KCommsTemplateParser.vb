@@ -112,23 +112,23 @@ Public Class KCommsTemplateParser
                 ' goes to 3, ADDRESS3 to 4, ADDRESS4 to 5 and the postcode to 6
                 ' (EmployeeAddress4), and slot 7 is left empty.
                 Dim loI As Integer = 3
-                If Not String.IsNullOrEmpty(lRow("ADDRESS1")) Then
+                If Not String.IsNullOrEmpty(lRow("ADDRESS1").ToString) Then
                     fBookMarkValues(loI) = lRow("ADDRESS1")
                     loI = loI + 1
                 End If
-                If Not String.IsNullOrEmpty(lRow("ADDRESS2")) Then
+                If Not String.IsNullOrEmpty(lRow("ADDRESS2").ToString) Then
                     fBookMarkValues(loI) = lRow("ADDRESS2")
                     loI = loI + 1
                 End If
-                If Not String.IsNullOrEmpty(lRow("ADDRESS3")) Then
+                If Not String.IsNullOrEmpty(lRow("ADDRESS3").ToString) Then
                     fBookMarkValues(loI) = lRow("ADDRESS3")
                     loI = loI + 1
                 End If
-                If Not String.IsNullOrEmpty(lRow("ADDRESS4")) Then
+                If Not String.IsNullOrEmpty(lRow("ADDRESS4").ToString) Then
                     fBookMarkValues(loI) = lRow("ADDRESS4")
                     loI = loI + 1
                 End If
-                If Not String.IsNullOrEmpty(lRow("postcode")) Then
+                If Not String.IsNullOrEmpty(lRow("postcode").ToString) Then
                     fBookMarkValues(loI) = lRow("postcode")
                     loI = loI + 1
                 End If
@@ -171,7 +171,7 @@ Public Class KCommsTemplateParser
 
 
         Catch ex As Exception
-            Throw New Exception("KCommsTemplateParser : setBookMarks()", ex.InnerException)
+            Throw New Exception("KCommsTemplateParser : setBookMarks()", ex)
 
         End Try
 
@@ -224,7 +224,7 @@ Public Class KCommsTemplateParser
             System.IO.File.Copy(m_TemplatePath, lstrFilename)
 
         Catch ex As Exception
-            Throw New Exception("Template Parser : ProcessBookMarks() - Copy Template", ex.InnerException)
+            Throw New Exception("Template Parser : ProcessBookMarks() - Copy Template", ex)
         End Try
 
         Dim lTemplateDoc As WordprocessingDocument
@@ -240,7 +240,7 @@ Public Class KCommsTemplateParser
             lBody = lTemplateDoc.MainDocumentPart.Document.Body
 
         Catch ex As Exception
-            Throw New Exception("TemplateParser : ProcessBookMarks() - Opening Template", ex.InnerException)
+            Throw New Exception("TemplateParser : ProcessBookMarks() - Opening Template", ex)
         End Try
 
 
@@ -258,7 +258,8 @@ Public Class KCommsTemplateParser
 
 
         Catch ex As Exception
-            Throw New Exception("Template Parser : ProcessBookMarks() - Main Process", ex.InnerException)
+            lTemplateDoc.Dispose()
+            Throw New Exception("Template Parser : ProcessBookMarks() - Main Process", ex)
 
         End Try
 
@@ -295,7 +296,7 @@ Public Class KCommsTemplateParser
             End If
             GetFieldName = fieldName
         Catch ex As Exception
-            Throw New Exception("Template Parser : GetFieldName()", ex.InnerException)
+            Throw New Exception("Template Parser : GetFieldName()", ex)
         End Try
 
     End Function
@@ -428,6 +429,8 @@ Public Class KCommsTemplateParser
                             ' The new run copies those properties and holds the value, and it
                             ' takes the place of the first run. If either is missing, the field is
                             ' left as it is.
+                            lstrFieldRunProperties = String.Empty
+                            WRun = Nothing
                             For Each lrunFormat As RunProperties In lSimpleField.Descendants(Of RunProperties)
 
                                 'for the first run  - we expect a Run Tag from the Merge Field Code
@@ -476,6 +479,8 @@ Public Class KCommsTemplateParser
                     Else
 
                         'remove simplefields which are not in the list. their values remain the same....
+                        lstrText = String.Empty
+                        lOpenXMLRun = Nothing
                         For Each rp As RunProperties In lSimpleField.Descendants(Of RunProperties)
 
                             'for the first run  - we expect a Run Tag from the Merge Field Code
@@ -487,7 +492,7 @@ Public Class KCommsTemplateParser
 
                         ' A simple field that is not in the list has its first run replaced by a
                         ' run with the same properties and empty text, so its shown result is
-                        ' blanked.
+                        ' blanked. A field that holds no run is left as it is.
                         For Each rp As Run In lSimpleField.Descendants(Of Run)
                             lOpenXMLRun = rp
                             Exit For
@@ -498,7 +503,9 @@ Public Class KCommsTemplateParser
                             lRunProperties.Append(New RunProperties(lstrText)) 'Apend run properties
                             lRunProperties.Append(New Text(""))
                         End If
-                        lSimpleField.ReplaceChild(Of Run)(lRunProperties, lOpenXMLRun)
+                        If Not lOpenXMLRun Is Nothing Then
+                            lSimpleField.ReplaceChild(Of Run)(lRunProperties, lOpenXMLRun)
+                        End If
 
                     End If
 
@@ -507,7 +514,7 @@ Public Class KCommsTemplateParser
             Next
 
         Catch ex As Exception
-            Throw New Exception("Template Parser : replaceBookmarkFieldsWithValues()", ex.InnerException)
+            Throw New Exception("Template Parser : replaceBookmarkFieldsWithValues()", ex)
         End Try
     End Sub
 
@@ -525,7 +532,7 @@ Public Class KCommsTemplateParser
             getFieldValue = fBookMarkValues(pos)
 
         Catch ex As Exception
-            Throw New Exception("Template Parser : getFieldValue()", ex.InnerException)
+            Throw New Exception("Template Parser : getFieldValue()", ex)
         End Try
 
     End Function
