@@ -174,6 +174,7 @@ Public Class MDIComms
                 m_TemplateManager.Dispose()
                 m_TemplateManager = Nothing
             End If
+            m_Prb.Dispose()
         End Try
     End Sub
     ''' <summary>
