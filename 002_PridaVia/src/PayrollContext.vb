@@ -173,9 +173,9 @@ Public Class PayrollContext
             If .grdEmployees.RowCount Then
                 For i = 0 To .grdEmployees.RowCount - 1
                     .grdEmployees.Row = i
-                    ' Only row indices below lSelect that fall on a multiple of lUpdate advance
-                    ' the bar. This keeps Value at or below Maximum.
-                    If i Mod lUpdate = 0 And i < lSelect Then
+                    ' Only ticked rows advance the bar, one for every lUpdate of them (lMax counts
+                    ' those done), and at most lSelect times. This keeps Value at or below Maximum.
+                    If .grdEmployees.CurrentRow.Cells("SendSelect").Value = True And lMax Mod lUpdate = 0 And lMax < lSelect * lUpdate Then
                         m_Prb.pbBar.Value += 1
                     End If
 
