@@ -73,6 +73,17 @@ Public Class LetterTests
     End Sub
 
     <Test>
+    Public Sub AnErrorWhileGeneratingIsShownAndTheProgressCloses()
+        Dim Context As IContext = TestScreen.Start(New TestLinks(m_DataPath))
+        TestScreen.EmployeeList.grdEmployees.Row = 0
+        TestScreen.EmployeeList.grdEmployees.CurrentRow.Cells("SendSelect").Value = True
+        IO.File.WriteAllText(TestCompany.Folder & "/Broken.docx", "not a document")
+        Dim Progress As New frmProgress With {.TemplatePath = TestCompany.Folder.Replace("/", "\") & "\Broken.docx", .ProgramContext = Context}
+        StringAssert.EndsWith("ProcessBookMarks() - Opening Template", TestScreen.Answering(DialogResult.OK, Sub() Progress.ShowDialog()).Single)
+        Assert.IsFalse(Progress.Visible)
+    End Sub
+
+    <Test>
     Public Sub GenerateWithNobodyTickedSaysSo()
         TestScreen.Start(New TestLinks(m_DataPath))
         Dim Shown As List(Of String) = TestScreen.Answering(DialogResult.OK, Sub() TestScreen.ClickItem(TestScreen.Main.mdiButtonBar, "btnPrint"))

@@ -52,8 +52,14 @@ Public Class frmProgress
 
     Private Sub frmProgress_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
         ' This runs in Shown so the window is already on screen while letters are generated.
-        ' _TemplatePath is the backing field of TemplatePath.
-        ProgramContext.PrintOut(_TemplatePath, Me)
+        ' _TemplatePath is the backing field of TemplatePath. This form has no control box, so
+        ' after an error it is closed here.
+        Try
+            ProgramContext.PrintOut(_TemplatePath, Me)
+        Catch Ex As Exception
+            MsgBox(Ex.Message)
+            Close()
+        End Try
         If lmaxletters > 0 Then
             MsgBox(lmaxletters & " letters have been generated and can be found in the folder " & vbCrLf & OutPutPath, MsgBoxStyle.OkOnly, "Information")
         End If
