@@ -56,7 +56,8 @@ Public Class CompanyDataTests
         Assert.IsTrue(IO.Directory.Exists(Templates.MasterPath) AndAlso IO.Directory.Exists(Templates.OutputPath))
 
         Templates.OutputPath = "\letters\out"
-        Templates.Save()
+        Assert.IsTrue(Templates.Save())
+        Assert.AreEqual(Templates.SpecificPath, New INIFile(TestCompany.Folder & "/Data/Company.ini").GetString(New PayrollCompany(m_DataPath).CompanyName, "SpecificTemplatePath", ""))
         Assert.AreEqual("\letters\out", Dac.ExecScalarString("SELECT DOCXSAVELOCATION FROM sys_Company"))
         Assert.AreEqual("\letters\out", New PayrollTemplatesContext(Links, New PayrollCompany(m_DataPath)).OutputPath)
     End Sub

@@ -132,7 +132,7 @@ Partial Public Class PayrollTemplatesContext
       Dim paramlist() As DbParameter = {Parameter("@OutputPath", m_OutputPath)}
       ' True when at least one row changed. There is no WHERE clause, so every sys_Company row
       ' gets this path.
-      FileWasWritten = Not (Dac.ExecNonQueryParam("UPDATE sys_Company SET DOCXSAVELOCATION = @OutputPath", paramlist) = 0)
+      FileWasWritten = Not (Dac.ExecNonQueryParamNoScalar("UPDATE sys_Company SET DOCXSAVELOCATION = @OutputPath", paramlist) = 0)
     Catch ex As Exception
       Throw ex
     End Try
@@ -146,6 +146,7 @@ Partial Public Class PayrollTemplatesContext
     Dim BothFilesWritten As Boolean = False
 
     Dim WasWritten As Boolean = WriteOutputPath()
+    BothFilesWritten = WriteSpecificTemplatePath() And WasWritten
 
     Return BothFilesWritten
   End Function
