@@ -90,4 +90,22 @@ Public Class CompanyDataTests
         Assert.AreEqual(3, Dac.ExecuteDataTable("SELECT * FROM PAY_EMPLOYEE WHERE DEPT = @Dept", CType(Dac.Parameter("@Dept", "03"), DbParameter)).Rows.Count)
     End Sub
 
+    ''' <summary>
+    ''' Once its reader is closed, or its command has failed, ExecReader leaves the database file
+    ''' open nowhere in this process.
+    ''' </summary>
+    <Test, Apartment(Threading.ApartmentState.STA)>
+    Public Sub ReaderLeavesNoConnectionOpen()
+        Using Reader As DbDataReader = Dac.ExecReader("SELECT FORENAME FROM PAY_EMPLOYEE ORDER BY RefNo")
+            Assert.IsTrue(Reader.Read())
+            Assert.AreEqual("Alan", Reader("FORENAME"))
+        End Using
+        Assert.AreEqual(1, TestScreen.Answering(DialogResult.OK, Sub() Assert.IsNull(Dac.ExecReader("SELECT FORENAME FROM NoSuchTable"))).Count)
+
+        Dim Listing As New ProcessStartInfo("ls", "-l /proc/" & Process.GetCurrentProcess.Id & "/fd") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using Files As Process = Process.Start(Listing)
+            StringAssert.DoesNotContain(TestCompany.Folder & "/co1/company.mdb", Files.StandardOutput.ReadToEnd)
+        End Using
+    End Sub
+
 End Class

@@ -371,14 +371,16 @@ Public Class Dac
         Return result
     End Function
     ''' <summary>
-    ''' The connection stays open for the returned reader, and the caller owns the reader. On
-    ''' failure a message is shown and Nothing is returned.
+    ''' The connection stays open for the returned reader, and the caller owns the reader; closing
+    ''' it closes the connection. On failure the connection is closed, a message is shown and
+    ''' Nothing is returned.
     ''' </summary>
     Public Shared Function ExecReader(ByVal txt As String) As DbDataReader
         Dim dr As DbDataReader = Nothing
+        Dim conn As DbConnection = Nothing
 
         Try
-            Dim conn As DbConnection = GetConnection(sProviderName, False)
+            conn = GetConnection(sProviderName, False)
             conn.Open()
 
 
@@ -386,9 +388,10 @@ Public Class Dac
             cmd.CommandText = txt
             cmd.Connection = conn
 
-            dr = cmd.ExecuteReader()
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 
         Catch ex As Exception
+            If conn IsNot Nothing Then conn.Dispose()
             MsgBox(ex.ToString)
         End Try
 
