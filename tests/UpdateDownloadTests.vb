@@ -45,7 +45,7 @@ Public Class UpdateDownloadTests
     ''' download has ended in the temporary folder; then presses Return on the box it shows.
     ''' </summary>
     Private Function Download(ByVal pName As String, ByVal pSize As Long) As Process
-        Dim Info As New ProcessStartInfo("mono", """" & TestCompany.RepositoryFile("004_WebClientProgress/src/bin/Debug/net48/WebClientProgress.exe") & """ ""5|" & pName & "|0""")
+        Dim Info As New ProcessStartInfo("mono", """" & TestCompany.RepositoryFile("WebClientProgress/bin/Debug/net48/WebClientProgress.exe") & """ ""5|" & pName & "|0""")
         Info.UseShellExecute = False
         Info.EnvironmentVariables("TEMP") = m_Folder & "/temp"
         Dim Downloader As Process = Process.Start(Info)
