@@ -69,18 +69,15 @@ Public Class Dac
 
     ' Creates a DBCommand based on the providerName
     Public Shared Function GetCommand(ByVal sProviderName As String) As DbCommand
-        Dim Command As DbCommand = GetDbFactory(sProviderName).CreateCommand()
-        Return Command
+        Return GetDbFactory(sProviderName).CreateCommand()
     End Function
     Public Shared Function GetParamater(ByVal sProviderName As String) As DbParameter
-        Dim param As DbParameter = GetDbFactory(sProviderName).CreateParameter
-        Return param
+        Return GetDbFactory(sProviderName).CreateParameter
     End Function
 
     ' Creates a DBAdapter based on the providerName
     Public Shared Function GetAdapter(ByVal sProviderName As String) As DbDataAdapter
-        Dim adapter As DbDataAdapter = GetDbFactory(sProviderName).CreateDataAdapter()
-        Return adapter
+        Return GetDbFactory(sProviderName).CreateDataAdapter()
     End Function
 
     ''' <summary>
@@ -128,10 +125,8 @@ Public Class Dac
         ' use for no type conversions
         'Return value is number of rows affected
 
-        Dim mCommandType As CommandType
         Dim iRowsAffected As Integer = 0
 
-        Dim singleParam As DbParameter = Nothing
         Dim paramList() As DbParameter = Nothing
         ' Create the connection object
         Dim connection As DbConnection = Nothing
@@ -172,10 +167,9 @@ Public Class Dac
 
         ' Create the connection object
         Dim connection As DbConnection = Nothing
-        Dim iRowsAffected As Integer
+        Dim iResult As Integer
 
         Dim sqlCommand As DbCommand
-        Dim para As DbParameter
 
         Try
             connection = GetConnection(sProviderName, False)
@@ -194,7 +188,7 @@ Public Class Dac
                     sqlCommand.Connection = connection
                     sqlCommand.CommandType = CommandType.Text
                     sqlCommand.CommandText = CommandTextIn
-                    iRowsAffected = Convert.ToInt32(sqlCommand.ExecuteScalar())
+                    iResult = Convert.ToInt32(sqlCommand.ExecuteScalar())
                 End Using
             End Using
 
@@ -204,14 +198,14 @@ Public Class Dac
 
         End Try
 
-        Return iRowsAffected
+        Return iResult
 
     End Function
 
     Public Shared Function ExecScalarValue(ByVal CommandTextIn As String) As Double
         ' use for no type conversions. To used for Scalar function returns values
 
-        Dim iRowsAffected As Double
+        Dim dResult As Double
 
         Dim rValue As Object
         Dim conn As DbConnection
@@ -231,7 +225,7 @@ Public Class Dac
                     sqlCommand.CommandText = CommandTextIn
                     rValue = sqlCommand.ExecuteScalar()
                     If Not IsDBNull(rValue) Then
-                        iRowsAffected = Convert.ToDouble(rValue)
+                        dResult = Convert.ToDouble(rValue)
                     End If
 
                 End Using
@@ -245,7 +239,7 @@ Public Class Dac
         End Try
 
 
-        Return iRowsAffected
+        Return dResult
 
     End Function
     ''' <summary>
@@ -254,7 +248,7 @@ Public Class Dac
     Public Shared Function ExecScalarString(ByVal CommandTextIn As String) As String
         ' use for no type conversions
 
-        Dim param As Object
+        Dim rValue As Object
         Dim conn As DbConnection
         Dim sqlCommand As DbCommand
 
@@ -269,11 +263,11 @@ Public Class Dac
                     sqlCommand.Connection = conn
                     sqlCommand.CommandType = CommandType.Text
                     sqlCommand.CommandText = CommandTextIn
-                    param = sqlCommand.ExecuteScalar()
-                    If IsDBNull(param) Then
+                    rValue = sqlCommand.ExecuteScalar()
+                    If IsDBNull(rValue) Then
                         Return ""
                     Else
-                        Return CStr(param)
+                        Return CStr(rValue)
                     End If
 
                 End Using
@@ -495,7 +489,6 @@ Public Class Dac
 
         Dim iReturn As Integer = 0
         Dim returnVal As DbParameter = Nothing
-        Dim dt As New DataTable
 
         ' Create the connection object
         Dim connection As DbConnection = Nothing
@@ -571,8 +564,7 @@ Public Class Dac
 
         ' The Jet 4.0 OLE DB provider loads only in 32-bit processes. If DataPath is Nothing, Data
         ' Source is empty and Open fails.
-        Dim connectionString As String = String.Format("Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Database Password=YOUR_DB_PASSWORD;Data Source={0}", myDataPath)
-        Return connectionString
+        Return String.Format("Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Database Password=YOUR_DB_PASSWORD;Data Source={0}", myDataPath)
     End Function
     ''' <summary>
     ''' Creates a provider object to access the database and Create connections & commands
@@ -624,9 +616,7 @@ Public Class Dac
 
         'Retrieves a specific DbProviderFactory based on the Data provider invariant name. 
         'The Invariant Name is used to uniquely identify the data provider.
-        Dim objFactory As System.Data.Common.DbProviderFactory = _
-         System.Data.Common.DbProviderFactories.GetFactory(_providerName)
-        Return objFactory
+        Return System.Data.Common.DbProviderFactories.GetFactory(_providerName)
     End Function
 
 
