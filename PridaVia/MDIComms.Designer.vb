@@ -25,8 +25,8 @@ Partial Class MDIComms
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
         Dim Style1 As Janus.Windows.Common.JanusColorScheme = New Janus.Windows.Common.JanusColorScheme()
-        Dim UiButton1 As Janus.Windows.ButtonBar.ButtonBarGroup = New Janus.Windows.ButtonBar.ButtonBarGroup()
-        Dim UiButton5 As Janus.Windows.ButtonBar.ButtonBarItem = New Janus.Windows.ButtonBar.ButtonBarItem()
+        Dim grpControl As Janus.Windows.ButtonBar.ButtonBarGroup = New Janus.Windows.ButtonBar.ButtonBarGroup()
+        Dim btnSelectAll As Janus.Windows.ButtonBar.ButtonBarItem = New Janus.Windows.ButtonBar.ButtonBarItem()
         Dim btnDeSelectAll As Janus.Windows.ButtonBar.ButtonBarItem
         Dim btnTemplates As Janus.Windows.ButtonBar.ButtonBarItem
         Dim btnPrint As Janus.Windows.ButtonBar.ButtonBarItem
@@ -69,10 +69,10 @@ Partial Class MDIComms
         Me.mdiButtonBar.AllowDragGroups = False
         Me.mdiButtonBar.Dock = System.Windows.Forms.DockStyle.Top
         Me.mdiButtonBar.GroupAppearance = Janus.Windows.ButtonBar.GroupAppearance.Flat
-        UiButton1.BackGroundImageDrawMode = Janus.Windows.ButtonBar.ImageDrawMode.StretchHorizontal
-        UiButton5.Image = CType(resources.GetObject("mdiButtonBar_Item_0_0.Image"), System.Drawing.Image)
-        UiButton5.Key = "btnSelectAll"
-        UiButton5.Text = "&Select All"
+        grpControl.BackGroundImageDrawMode = Janus.Windows.ButtonBar.ImageDrawMode.StretchHorizontal
+        btnSelectAll.Image = CType(resources.GetObject("mdiButtonBar_Item_0_0.Image"), System.Drawing.Image)
+        btnSelectAll.Key = "btnSelectAll"
+        btnSelectAll.Text = "&Select All"
         btnDeSelectAll.Image = CType(resources.GetObject("mdiButtonBar_Item_0_1.Image"), System.Drawing.Image)
         btnDeSelectAll.Key = "btnDeselectAll"
         btnDeSelectAll.Text = "&Deselect All"
@@ -91,11 +91,11 @@ Partial Class MDIComms
         btnSetting.Image = CType(resources.GetObject("mdiButtonBar_Item_0_6.Image"), System.Drawing.Image)
         btnSetting.Key = "btnSetting"
         btnSetting.Text = "S&ettings"
-        UiButton1.Items.AddRange(New Janus.Windows.ButtonBar.ButtonBarItem() {UiButton5, btnDeSelectAll, btnTemplates, btnPrint, btnWord, SEP1, btnSetting})
-        UiButton1.Key = "grpControl"
-        UiButton1.Text = "Control"
-        UiButton1.TextAlignment = Janus.Windows.ButtonBar.Alignment.Near
-        Me.mdiButtonBar.Groups.AddRange(New Janus.Windows.ButtonBar.ButtonBarGroup() {UiButton1})
+        grpControl.Items.AddRange(New Janus.Windows.ButtonBar.ButtonBarItem() {btnSelectAll, btnDeSelectAll, btnTemplates, btnPrint, btnWord, SEP1, btnSetting})
+        grpControl.Key = "grpControl"
+        grpControl.Text = "Control"
+        grpControl.TextAlignment = Janus.Windows.ButtonBar.Alignment.Near
+        Me.mdiButtonBar.Groups.AddRange(New Janus.Windows.ButtonBar.ButtonBarGroup() {grpControl})
         Me.mdiButtonBar.HeaderGroupVisible = False
         Me.mdiButtonBar.ItemAppearance = Janus.Windows.ButtonBar.ItemAppearance.Flat
         Me.mdiButtonBar.KeepSelection = False

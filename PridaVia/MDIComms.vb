@@ -71,7 +71,7 @@ Public Class MDIComms
         End Try
     End Sub
     Private Sub mdiButtonBar_ItemClick(sender As Object, e As Janus.Windows.ButtonBar.ItemEventArgs) Handles mdiButtonBar.ItemClick
-        Dim strPrintPath As String
+        Dim strSetupPath As String
         Dim m_TemplateManager As frmTemplateManager = Nothing
         Dim frmSetting As frmSettings = Nothing
         Dim m_Prb As New frmProgress
@@ -135,12 +135,12 @@ Public Class MDIComms
                         Else
                             ' The setup beside the executable is tried first, then the folder
                             ' stored in the registry.
-                            strPrintPath = System.IO.Path.Combine(System.Windows.Forms.Application.StartupPath, "Setup.exe")
-                            If IO.File.Exists(strPrintPath) Then
-                                Process.Start(strPrintPath, "/norestart")
+                            strSetupPath = System.IO.Path.Combine(System.Windows.Forms.Application.StartupPath, "Setup.exe")
+                            If IO.File.Exists(strSetupPath) Then
+                                Process.Start(strSetupPath, "/norestart")
                             Else
-                                strPrintPath = SetupExePath()
-                                If IO.File.Exists(strPrintPath) Then
+                                strSetupPath = SetupExePath()
+                                If IO.File.Exists(strSetupPath) Then
                                     Process.Start(SetupExePath(), "/norestart")
                                 Else
                                     MessageBox.Show("Unable to find the Word Setup install", "Missing Setup file", MessageBoxButtons.OK, MessageBoxIcon.Information)

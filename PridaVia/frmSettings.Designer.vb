@@ -32,7 +32,7 @@ Partial Class frmSettings
         Me.btn_ChoosePayrollOutputPath = New Janus.Windows.EditControls.UIButton
         Me.FolderBrowserDialog = New System.Windows.Forms.FolderBrowserDialog
         Me.tb_MasterTemplatePath = New System.Windows.Forms.TextBox
-        Me.Label1 = New System.Windows.Forms.Label
+        Me.lblMasterTemplatePath = New System.Windows.Forms.Label
         Me.SuspendLayout()
         '
         'lblPRTemplatePath
@@ -101,14 +101,14 @@ Partial Class frmSettings
         Me.tb_MasterTemplatePath.Size = New System.Drawing.Size(422, 20)
         Me.tb_MasterTemplatePath.TabIndex = 11
         '
-        'Label1
+        'lblMasterTemplatePath
         '
-        Me.Label1.AutoSize = True
-        Me.Label1.Location = New System.Drawing.Point(16, 15)
-        Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(111, 13)
-        Me.Label1.TabIndex = 10
-        Me.Label1.Text = "Master Template Path"
+        Me.lblMasterTemplatePath.AutoSize = True
+        Me.lblMasterTemplatePath.Location = New System.Drawing.Point(16, 15)
+        Me.lblMasterTemplatePath.Name = "lblMasterTemplatePath"
+        Me.lblMasterTemplatePath.Size = New System.Drawing.Size(111, 13)
+        Me.lblMasterTemplatePath.TabIndex = 10
+        Me.lblMasterTemplatePath.Text = "Master Template Path"
         '
         'frmSettings
         '
@@ -116,7 +116,7 @@ Partial Class frmSettings
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(611, 148)
         Me.Controls.Add(Me.tb_MasterTemplatePath)
-        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.lblMasterTemplatePath)
         Me.Controls.Add(Me.btn_ChoosePayrollOutputPath)
         Me.Controls.Add(Me.btn_Cancel)
         Me.Controls.Add(Me.btn_Apply)
@@ -144,5 +144,5 @@ Partial Class frmSettings
     Friend WithEvents btn_ChoosePayrollOutputPath As Janus.Windows.EditControls.UIButton
     Friend WithEvents FolderBrowserDialog As System.Windows.Forms.FolderBrowserDialog
     Friend WithEvents tb_MasterTemplatePath As System.Windows.Forms.TextBox
-    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents lblMasterTemplatePath As System.Windows.Forms.Label
 End Class
