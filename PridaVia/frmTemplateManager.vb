@@ -11,7 +11,6 @@ Public Class frmTemplateManager
     Dim rootDir As String = MDIComms.Context.TemplateHandler.MasterPath
     Dim rootSDir As String = MDIComms.Context.TemplateHandler.SpecificPath
     Dim LabelEdit As String = String.Empty
-    Dim labelNew As String = String.Empty
     Private m_SelectedNode As TreeNode
     ''' <summary>
     ''' Starts as the company folder path, so a caller reading SelectedTemplatePath after Close gets
@@ -21,7 +20,7 @@ Public Class frmTemplateManager
     Private m_Management As Boolean = True
     Private bTreeActive As Boolean = False
 
-    Private my_TemplateHandler As AEShared.absTemplates
+    Private m_TemplateHandler As AEShared.absTemplates
 #End Region
 
 #Region " Properties "
@@ -55,10 +54,10 @@ Public Class frmTemplateManager
     ''' </summary>
     Public Property TemplateHandler() As AEShared.absTemplates
         Get
-            Return my_TemplateHandler
+            Return m_TemplateHandler
         End Get
         Set(ByVal value As AEShared.absTemplates)
-            my_TemplateHandler = value
+            m_TemplateHandler = value
         End Set
     End Property
 #End Region
@@ -139,13 +138,13 @@ Public Class frmTemplateManager
     End Sub
 
     ''' <summary>
-    ''' iter False adds the root node and reads the master folder. iter True reuses that node and
-    ''' reads the company folder. rootDir keeps the value of the last pass.
+    ''' bCompany False adds the root node and reads the master folder. bCompany True reuses that
+    ''' node and reads the company folder. rootDir keeps the value of the last pass.
     ''' </summary>
-    Private Sub SetRoot(ByVal iter As Boolean)
+    Private Sub SetRoot(ByVal bCompany As Boolean)
         Try
             Dim nd As TreeNode
-            If iter Then
+            If bCompany Then
                 'set the node.
                 nd = TreeView1.Nodes("Templates")
             Else
@@ -154,7 +153,7 @@ Public Class frmTemplateManager
                 nd.Name = "Templates"
             End If
 
-            If iter Then
+            If bCompany Then
                 'set the specific root dir
                 If IO.Directory.Exists(MDIComms.Context.TemplateHandler.SpecificPath) Then
                     rootDir = MDIComms.Context.TemplateHandler.SpecificPath
@@ -176,7 +175,7 @@ Public Class frmTemplateManager
                 nd.ImageIndex = 0
                 nd.SelectedImageIndex = 0
 
-                PopulateTreeView(rootDir, nd, iter)
+                PopulateTreeView(rootDir, nd, bCompany)
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -187,7 +186,7 @@ Public Class frmTemplateManager
     ''' Node Tags hold full paths. The rest of the form treats a Tag containing "." as a file and
     ''' anything else as a category folder.
     ''' </summary>
-    Private Sub PopulateTreeView(ByVal dir As String, ByVal parentNode As TreeNode, ByVal Iter As Boolean)
+    Private Sub PopulateTreeView(ByVal dir As String, ByVal parentNode As TreeNode, ByVal bCompany As Boolean)
 
 
         Dim folder As String = String.Empty
@@ -211,8 +210,8 @@ Public Class frmTemplateManager
                         nd.Tag = fn
                         nd.Name = fln
                         ' Image 2 marks company templates and image 1 marks master templates.
-                        nd.ImageIndex = CInt(IIf(Iter, 2, 1))
-                        nd.SelectedImageIndex = CInt(IIf(Iter, 2, 1))
+                        nd.ImageIndex = CInt(IIf(bCompany, 2, 1))
+                        nd.SelectedImageIndex = CInt(IIf(bCompany, 2, 1))
                     End If
                 Next
             End If
@@ -225,9 +224,9 @@ Public Class frmTemplateManager
                 For Each folder In subDirectoryEntries
 
                     fn = System.IO.Path.GetFileName(folder)
-                    ' The master pass (Iter False) reuses a node with that name under the parent,
-                    ' else adds one. The company pass always adds its folder nodes.
-                    If Not Iter Then
+                    ' The master pass (bCompany False) reuses a node with that name under the
+                    ' parent, else adds one. The company pass always adds its folder nodes.
+                    If Not bCompany Then
                         tr = If(parentNode.Nodes(fn), parentNode.Nodes.Add(fn, fn))
                     Else
                         tr = parentNode.Nodes.Add(fn, fn)
@@ -239,7 +238,7 @@ Public Class frmTemplateManager
                         tr.Name = System.IO.Path.GetFileName(folder)
                         tr.ImageIndex = 0
                         tr.SelectedImageIndex = 0
-                        PopulateTreeView(folder, tr, Iter)
+                        PopulateTreeView(folder, tr, bCompany)
                     End If
 
                 Next
@@ -333,10 +332,10 @@ Public Class frmTemplateManager
                 LabelEdit = m_SelectedNode.Text
                 btn_Select.Enabled = m_SelectedNode.Tag.ToString.Contains(".") 'is a file
                 'reset copy enabled
-                If m_SelectedNode.Tag.ToString.Contains(my_TemplateHandler.MasterPath) AndAlso m_SelectedNode.Tag.ToString.Contains(".") Then 'is a file
+                If m_SelectedNode.Tag.ToString.Contains(m_TemplateHandler.MasterPath) AndAlso m_SelectedNode.Tag.ToString.Contains(".") Then 'is a file
                     bbrTemplate.Groups.Item(0).Items.Item("btnCopyToMaster").Enabled = False
                     bbrTemplate.Groups.Item(0).Items.Item("btnCopyToCompany").Enabled = True
-                ElseIf m_SelectedNode.Tag.ToString.Contains(my_TemplateHandler.SpecificPath) AndAlso m_SelectedNode.Tag.ToString.Contains(".") Then 'is a file
+                ElseIf m_SelectedNode.Tag.ToString.Contains(m_TemplateHandler.SpecificPath) AndAlso m_SelectedNode.Tag.ToString.Contains(".") Then 'is a file
                     bbrTemplate.Groups.Item(0).Items.Item("btnCopyToMaster").Enabled = True
                     bbrTemplate.Groups.Item(0).Items.Item("btnCopyToCompany").Enabled = False
                 Else
@@ -356,7 +355,6 @@ Public Class frmTemplateManager
         Dim ctr As Long = 1
         Dim ncat As String = "New Category"
         nc = ncat & ctr.ToString
-        Dim dirInf As New TreeNode
         Try
             ' Tries "New Category1" through "New Category100" and stops at the first free name.
             ' With 1 and 2 taken, it creates "New Category3".
@@ -393,15 +391,15 @@ Public Class frmTemplateManager
 
     Private Sub DeleteCategory()
         ' asks for confirmation, warning if the category contains templates.
-        Dim dir As String()
+        Dim files As String()
         Dim msg As String = String.Empty
         Try
             If Not m_SelectedNode.Parent Is Nothing Then
                 If Not m_SelectedNode.Tag.ToString.Contains(".") Then
                     ' Only files directly in the folder count toward the warning; subfolders do
                     ' not. The node's Tag is the folder's full path.
-                    dir = Directory.GetFiles(CStr(m_SelectedNode.Tag))
-                    If dir.Length > 0 Then
+                    files = Directory.GetFiles(CStr(m_SelectedNode.Tag))
+                    If files.Length > 0 Then
                         msg = "There are templates in the selected category " & m_SelectedNode.Text & "." & vbCrLf & "Are you sure you want to delete this category?"
                     Else
                         msg = "Delete Category " & m_SelectedNode.Text & "."
@@ -428,10 +426,8 @@ Public Class frmTemplateManager
 #Region " Template Management "
 
     Private Sub AddTemplate()
-        Dim nc As String
         Try
 
-            nc = String.Empty
             ' Lets Activated rebuild the tree if focus returns before the refresh below.
             bTreeActive = True
             With OpenFileDialog
@@ -448,7 +444,7 @@ Public Class frmTemplateManager
             If Not OpenFileDialog.SafeFileName = "" Then
                 ' CopyFile takes the destination first. New templates always land in the top of
                 ' the master folder, whatever category is selected.
-                CopyFile(my_TemplateHandler.MasterPath & OpenFileDialog.SafeFileName, OpenFileDialog.FileName)
+                CopyFile(m_TemplateHandler.MasterPath & OpenFileDialog.SafeFileName, OpenFileDialog.FileName)
             End If
             RefreshTheTree()
         Catch ex As Exception
@@ -476,14 +472,12 @@ Public Class frmTemplateManager
 
     Private Sub EditTemplate()
         Try
-            Dim pname As String = String.Empty
             bTreeActive = True
             If Not m_SelectedNode.Parent Is Nothing Then
                 If m_SelectedNode.Tag.ToString.Contains(".") Then
-                    pname = CStr(m_SelectedNode.Tag)
                     ' Opens the file with its associated application. The tree refreshes on
                     ' reactivation so that changes made there show up.
-                    Process.Start(pname)
+                    Process.Start(CStr(m_SelectedNode.Tag))
                 End If
             End If
         Catch ex As Exception
@@ -649,23 +643,23 @@ Public Class frmTemplateManager
 
     Private Sub CopyTo(ByVal Master As Boolean)
         Dim bOk As Boolean = False
-        Dim SrcStr As String = String.Empty
-        ' Despite the names, DestStr is the selected file and is the copy source. SrcStr is the
-        ' mirror path in the other root and is the copy destination.
-        Dim DestStr As String = CStr(m_SelectedNode.Tag)
+        Dim DestStr As String = String.Empty
+        ' The selected file is the copy source, and its mirror path in the other root is the
+        ' destination.
+        Dim SrcStr As String = CStr(m_SelectedNode.Tag)
 
         If Master Then
             'copy to master
-            SrcStr = m_SelectedNode.Tag.ToString.Replace(my_TemplateHandler.SpecificPath, my_TemplateHandler.MasterPath)
+            DestStr = m_SelectedNode.Tag.ToString.Replace(m_TemplateHandler.SpecificPath, m_TemplateHandler.MasterPath)
             ' Collapses doubled separators left when the two roots end differently, after the
             ' first character so that a network path keeps its leading "\\".
-            SrcStr = Strings.Left(SrcStr, 1) & Mid(SrcStr, 2).Replace("\\", "\")
+            DestStr = Strings.Left(DestStr, 1) & Mid(DestStr, 2).Replace("\\", "\")
         Else
             'copy to company
-            SrcStr = m_SelectedNode.Tag.ToString.Replace(my_TemplateHandler.MasterPath, my_TemplateHandler.SpecificPath)
+            DestStr = m_SelectedNode.Tag.ToString.Replace(m_TemplateHandler.MasterPath, m_TemplateHandler.SpecificPath)
         End If
         ' A missing selection throws here and is reported by the ItemClick handler.
-        CopyFile(SrcStr, DestStr)
+        CopyFile(DestStr, SrcStr)
         RefreshTheTree()
 
     End Sub
