@@ -185,8 +185,6 @@ Public Class KCommsTemplateParser
         Dim lstrFilename As String
         Dim lstrSave As String
         Dim lintSlashPos, lintLen As Integer
-        Dim lstrTemplate As String
-        Dim pbookMarkValues As Dictionary(Of String, String) = New Dictionary(Of String, String)
         Dim pCount As Long = 1
         Dim lRow As DataRow = Nothing
 
@@ -228,15 +226,11 @@ Public Class KCommsTemplateParser
         End Try
 
         Dim lTemplateDoc As WordprocessingDocument
-        Dim lDocument As DocumentFormat.OpenXml.OpenXmlElement
         Dim lBody As Body
 
         Try
-            lstrTemplate = m_TemplatePath
-
             ' The copy is opened for writing, so the template itself is never changed.
             lTemplateDoc = WordprocessingDocument.Open(lstrFilename, True)
-            lDocument = lTemplateDoc.MainDocumentPart.Document
             lBody = lTemplateDoc.MainDocumentPart.Document.Body
 
         Catch ex As Exception
@@ -335,7 +329,7 @@ Public Class KCommsTemplateParser
 
         Dim lRunFields As Text
 
-        Dim lOpenXMLRun, lRunProperties As Run
+        Dim lOpenXMLRun, lNewRun As Run
 
         Dim lstrFieldRunProperties As String = String.Empty
 
@@ -350,7 +344,6 @@ Public Class KCommsTemplateParser
         Dim lField As FieldCode
         Dim lrunText As Text
         Dim lSimpleField As SimpleField
-        Dim lrunproperty As RunProperties
 
         Try
 
@@ -381,7 +374,7 @@ Public Class KCommsTemplateParser
 
                         'added so only bookmarklist are changed
 
-                        If fBookmarks.Contains(Trim(lstrFieldName)) = True Then
+                        If fBookmarks.Contains(Trim(lstrFieldName)) Then
 
                             lstrfieldValue = getFieldValue(lstrFieldName)
 
@@ -453,23 +446,23 @@ Public Class KCommsTemplateParser
                             ' For each bm field, create a run of properties/run/text
                             '  Replace
 
-                            If lstrFieldRunProperties <> "" = True And (Not WRun Is Nothing) = True Then
+                            If lstrFieldRunProperties <> "" And Not WRun Is Nothing Then
 
                                 'Append bm Value
 
                                 lRunFields = New Text(lstrfieldValue)
 
-                                lRunProperties = New Run 'clean out 
+                                lNewRun = New Run 'clean out 
 
                                 If Not String.IsNullOrEmpty(lstrFieldRunProperties) Then
 
-                                    lRunProperties.Append(New RunProperties(lstrFieldRunProperties)) 'Apend run properties
-                                    lRunProperties.Append(lRunFields)
+                                    lNewRun.Append(New RunProperties(lstrFieldRunProperties)) 'Apend run properties
+                                    lNewRun.Append(lRunFields)
 
 
                                 End If
 
-                                lSimpleField.ReplaceChild(Of Run)(lRunProperties, WRun)
+                                lSimpleField.ReplaceChild(Of Run)(lNewRun, WRun)
 
 
                             End If
@@ -498,13 +491,13 @@ Public Class KCommsTemplateParser
                             Exit For
                         Next
 
-                        lRunProperties = New Run
+                        lNewRun = New Run
                         If Not String.IsNullOrEmpty(lstrText) Then
-                            lRunProperties.Append(New RunProperties(lstrText)) 'Apend run properties
-                            lRunProperties.Append(New Text(""))
+                            lNewRun.Append(New RunProperties(lstrText)) 'Apend run properties
+                            lNewRun.Append(New Text(""))
                         End If
                         If Not lOpenXMLRun Is Nothing Then
-                            lSimpleField.ReplaceChild(Of Run)(lRunProperties, lOpenXMLRun)
+                            lSimpleField.ReplaceChild(Of Run)(lNewRun, lOpenXMLRun)
                         End If
 
                     End If
