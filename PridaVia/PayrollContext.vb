@@ -41,8 +41,7 @@ Public Class PayrollContext
 
             ' The linked path is set first, so the test in CheckDataPath runs against it.
             Dac.DataPath = m_Comms.LinkedDataPath
-            Dim bResult As Boolean = CheckDataPath(0)
-            If bResult = True Then
+            If CheckDataPath(0) Then
                 ' Substring(3) drops the drive prefix, so LinkedDataPath needs at least three
                 ' characters. For example, "C:\Data\Pay" becomes
                 ' "<LocalAppData>\VirtualStore\Data\Pay".
@@ -108,11 +107,10 @@ Public Class PayrollContext
     Public Function CheckDataPath(iloop As Integer) As Boolean
         Dim b As Boolean
         Dim sSql As String
-        Dim Value As Object
 
         sSql = "Update SYS_COMPANY set serial_no = ''"
         Try
-            Value = Dac.ExecNonQuery(sSql)
+            Dac.ExecNonQuery(sSql)
             b = True
         Catch ex As Exception
             b = False
@@ -124,9 +122,9 @@ Public Class PayrollContext
 
     Public Sub PrintOut(ByVal TemplatePath As String, ByRef m_Prb As frmProgress) Implements IContext.PrintOut
         Dim TempLogFileEntry As KLogFileEntry
-        Dim ds As DataTable
+        Dim dt As DataTable
         Dim Parser As KCommsTemplateParser = Nothing
-        ds = Nothing
+        dt = Nothing
 
         Dim strOutput As String, strFilename As String
         With m_Form
@@ -187,8 +185,8 @@ Public Class PayrollContext
                         sSQL.Append("FROM PAY_EMPLOYEE AS PE LEFT JOIN PAY_PENSIONS AS PP ON PE.PENSIONLINK = PP.REFNO ")
                         sSQL.AppendFormat("WHERE PE.RefNo = {0}", .grdEmployees.CurrentRow.Cells("RefNo").Value)
 
-                        ds = Dac.ExecDataTable(sSQL.ToString)
-                        Parser = New KCommsTemplateParser(TemplatePath, m_Templates.OutputPath, ds, m_Company)
+                        dt = Dac.ExecDataTable(sSQL.ToString)
+                        Parser = New KCommsTemplateParser(TemplatePath, m_Templates.OutputPath, dt, m_Company)
                         Parser.setBookmarks()
                         strOutput = Parser.ProcessBookmarks
                         ' When the parser returns empty output, no log entry is written and the
@@ -279,8 +277,8 @@ Public Class PayrollContext
                 End If
                 .GridDataTable = Dac.ExecDataTable(strSQL)
                 Call setDepartmentList()
-                .MdiParent = mdiComms
-                .SetVisualStyleManager(mdiComms.VisualStyleManager1)
+                .MdiParent = MDIComms
+                .SetVisualStyleManager(MDIComms.VisualStyleManager1)
                 .Show()
 
                 Dim i As Integer
@@ -306,8 +304,8 @@ Public Class PayrollContext
     Private Sub setDepartmentList()
 
         Dim depts As Janus.Windows.GridEX.GridEXColumn
-        Dim rs As DataTable
-        Dim dt As DataRow
+        Dim dt As DataTable
+        Dim dr As DataRow
         Dim vlist As Janus.Windows.GridEX.GridEXValueListItemCollection
 
 
@@ -315,13 +313,13 @@ Public Class PayrollContext
             ' Fills the DEPT value list from the 'DP' lookups, so codes show as descriptions.
             ' Comparing on Text sorts and groups by that description.
             depts = m_Form.grdEmployees.RootTable.Columns("DEPT")
-            rs = Dac.ExecDataTable("SELECT CODE,DESC FROM SYS_LOOKUP WHERE [TYPE] = 'DP'")
+            dt = Dac.ExecDataTable("SELECT CODE,DESC FROM SYS_LOOKUP WHERE [TYPE] = 'DP'")
             depts.HasValueList = True
             vlist = depts.ValueList
 
             '---This is to populate the value list of the 'DEPT' field for the Grid.
-            For Each dt In rs.Rows
-                vlist.Add(dt("CODE"), CStr(dt("DESC")))
+            For Each dr In dt.Rows
+                vlist.Add(dr("CODE"), CStr(dr("DESC")))
             Next
             depts.CompareTarget = Janus.Windows.GridEX.ColumnCompareTarget.Text
             depts.DefaultGroupInterval = Janus.Windows.GridEX.GroupInterval.Value
