@@ -52,7 +52,7 @@ Public Class frmPayrollList
 
 
     ''' <summary>
-    ''' Swicth the form style to that of the parent
+    ''' Switch the form style to that of the parent
     ''' </summary>
     ''' <param name="vsm">Parent Form Style</param>
     Public Sub SetVisualStyleManager(ByRef vsm As VisualStyleManager)
@@ -94,7 +94,7 @@ Public Class frmPayrollList
     ''' Resize
     ''' </summary>
     ''' <param name="sender">Default Object</param>
-    ''' <param name="e">Default EarsArgs</param>
+    ''' <param name="e">Default EventArgs</param>
     Private Sub frmPayrollList_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         Try
             Call MakeMaxi()
@@ -107,7 +107,7 @@ Public Class frmPayrollList
     ''' Reset the grid
     ''' </summary>
     ''' <param name="sender">Default Object</param>
-    ''' <param name="e">Default EarsArgs</param>
+    ''' <param name="e">Default EventArgs</param>
     Private Sub btn_GridReset_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_GridReset.Click
         Try
             ' With no stage, reset clears every filter. With a stage, it goes back to the stage

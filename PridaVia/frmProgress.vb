@@ -32,7 +32,7 @@ Public Class frmProgress
     ''' On form load, set the message in the dialogue box
     ''' </summary>
     ''' <param name="sender">Default Object</param>
-    ''' <param name="e">Default EarsArgs</param>
+    ''' <param name="e">Default EventArgs</param>
     ''' <remarks>Error trapping</remarks>
     Private Sub frmProgress_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
@@ -52,10 +52,9 @@ Public Class frmProgress
 
     Private Sub frmProgress_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
         ' This runs in Shown so the window is already on screen while letters are generated.
-        ' _TemplatePath is the backing field of TemplatePath. This form has no control box, so
-        ' after an error it is closed here.
+        ' This form has no control box, so after an error it is closed here.
         Try
-            ProgramContext.PrintOut(_TemplatePath, Me)
+            ProgramContext.PrintOut(TemplatePath, Me)
         Catch Ex As Exception
             MsgBox(Ex.Message)
             Close()

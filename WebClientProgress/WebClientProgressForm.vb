@@ -95,7 +95,7 @@ Public Class WebClientProgressForm
     End Sub
 
     Private Sub webClient_DownloadProgressChanged(ByVal sender As Object, ByVal e As DownloadProgressChangedEventArgs) Handles webClient.DownloadProgressChanged
-        downloadProgressBar.Value = CInt(e.ProgressPercentage)
+        downloadProgressBar.Value = e.ProgressPercentage
         lblPercentage.Text = e.ProgressPercentage & "%"
         Me.Text = lblPercentage.Text
         If e.TotalBytesToReceive Then
@@ -162,7 +162,7 @@ Public Class WebClientProgressForm
 
         Catch e As Exception
 
-            MsgBox("Could not start process " & ProcessPath & "  " & e.Message.ToString)
+            MsgBox("Could not start process " & ProcessPath & "  " & e.Message)
         End Try
     End Sub
 
@@ -187,9 +187,7 @@ Public Class WebClientProgressForm
 
         If SaveDownloadtoNewLocation.ShowDialog() = Windows.Forms.DialogResult.OK Then
             If lblLocation.Text <> SaveDownloadtoNewLocation.FileName Then
-                Dim sNewlocation As String
-                sNewlocation = SaveDownloadtoNewLocation.FileName
-                CopyFile(lblLocation.Text, sNewlocation)
+                CopyFile(lblLocation.Text, SaveDownloadtoNewLocation.FileName)
             End If
         End If
     End Sub
