@@ -12,5 +12,5 @@ Public Interface IContext
     Function Selected() As Boolean
     Sub SelectAll()
     Sub DeSelectAll()
-    Sub PrintOut(TemplatePath As String, ByRef m_Prb As frmProgress)
+    Sub PrintOut(TemplatePath As String, ByRef pProgress As frmProgress)
 End Interface

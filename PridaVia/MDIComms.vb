@@ -72,9 +72,9 @@ Public Class MDIComms
     End Sub
     Private Sub mdiButtonBar_ItemClick(sender As Object, e As Janus.Windows.ButtonBar.ItemEventArgs) Handles mdiButtonBar.ItemClick
         Dim strSetupPath As String
-        Dim m_TemplateManager As frmTemplateManager = Nothing
+        Dim TemplateManager As frmTemplateManager = Nothing
         Dim frmSetting As frmSettings = Nothing
-        Dim m_Prb As New frmProgress
+        Dim Progress As New frmProgress
         Try
             ' Every button, Settings included, is ignored until Load has built the program
             ' context.
@@ -90,21 +90,21 @@ Public Class MDIComms
                             ProgramContext.DeSelectAll()
                         End If
                     Case "btntemplatemanager"
-                        m_TemplateManager = New frmTemplateManager
-                        With m_TemplateManager
+                        TemplateManager = New frmTemplateManager
+                        With TemplateManager
                             .SetVisualStyleManager(VisualStyleManager1)
                             .TemplateHandler = TemplateContext
                             .Management = True
                             .ShowDialog()
                             .Close()
                         End With
-                        m_TemplateManager.Dispose()
-                        m_TemplateManager = Nothing
+                        TemplateManager.Dispose()
+                        TemplateManager = Nothing
                     Case "btnprint"
                         ' Templates are offered only when at least one employee is selected.
                         If ProgramContext.Selected Then
-                            m_TemplateManager = New frmTemplateManager
-                            With m_TemplateManager
+                            TemplateManager = New frmTemplateManager
+                            With TemplateManager
                                 .SetVisualStyleManager(VisualStyleManager1)
                                 .TemplateHandler = TemplateContext
                                 .Management = False
@@ -112,9 +112,9 @@ Public Class MDIComms
                                 If .DialogResult = DialogResult.OK Then
                                     ' An OK result with no template path gets a message instead of
                                     ' a run. Cancel does nothing.
-                                    If Not String.IsNullOrEmpty(m_TemplateManager.SelectedTemplatePath) Then
-                                        With m_Prb
-                                            .TemplatePath = m_TemplateManager.SelectedTemplatePath
+                                    If Not String.IsNullOrEmpty(TemplateManager.SelectedTemplatePath) Then
+                                        With Progress
+                                            .TemplatePath = TemplateManager.SelectedTemplatePath
                                             .ProgramContext = ProgramContext
                                             .ShowDialog()
                                         End With
@@ -124,8 +124,8 @@ Public Class MDIComms
                                 End If
                                 .Close()
                             End With
-                            m_TemplateManager.Dispose()
-                            m_TemplateManager = Nothing
+                            TemplateManager.Dispose()
+                            TemplateManager = Nothing
                         Else
                             MsgBox("You need to select at least one employee!", MsgBoxStyle.Information, "Print")
                         End If
@@ -170,11 +170,11 @@ Public Class MDIComms
                 frmSetting.Dispose()
                 frmSetting = Nothing
             End If
-            If m_TemplateManager IsNot Nothing Then
-                m_TemplateManager.Dispose()
-                m_TemplateManager = Nothing
+            If TemplateManager IsNot Nothing Then
+                TemplateManager.Dispose()
+                TemplateManager = Nothing
             End If
-            m_Prb.Dispose()
+            Progress.Dispose()
         End Try
     End Sub
     ''' <summary>

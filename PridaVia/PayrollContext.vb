@@ -120,7 +120,7 @@ Public Class PayrollContext
     End Function
 
 
-    Public Sub PrintOut(ByVal TemplatePath As String, ByRef m_Prb As frmProgress) Implements IContext.PrintOut
+    Public Sub PrintOut(ByVal TemplatePath As String, ByRef pProgress As frmProgress) Implements IContext.PrintOut
         Dim TempLogFileEntry As KLogFileEntry
         Dim dt As DataTable
         Dim Parser As KCommsTemplateParser = Nothing
@@ -159,7 +159,7 @@ Public Class PayrollContext
                 lUpdate = 1
             End If
 
-            With m_Prb
+            With pProgress
                 .lblMessage.Text = "Creating Output"
                 .OutPutPath = m_Templates.OutputPath
                 .pbBar.Maximum = CInt(lSelect)
@@ -174,7 +174,7 @@ Public Class PayrollContext
                     ' Only ticked rows advance the bar, one for every lUpdate of them (lMax counts
                     ' those done), and at most lSelect times. This keeps Value at or below Maximum.
                     If .grdEmployees.CurrentRow.Cells("SendSelect").Value = True And lMax Mod lUpdate = 0 And lMax < lSelect * lUpdate Then
-                        m_Prb.pbBar.Value += 1
+                        pProgress.pbBar.Value += 1
                     End If
 
                     If .grdEmployees.CurrentRow.Cells("SendSelect").Value = True Then
@@ -213,10 +213,10 @@ Public Class PayrollContext
                     Application.DoEvents()
                 Next
             End If
-            m_Prb.lmaxletters = lMax
-            ' m_Prb is ByRef, so clearing it here also clears the caller's reference.
-            m_Prb.Close()
-            m_Prb = Nothing
+            pProgress.lmaxletters = lMax
+            ' pProgress is ByRef, so clearing it here also clears the caller's reference.
+            pProgress.Close()
+            pProgress = Nothing
         End With
     End Sub
 
